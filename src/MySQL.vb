@@ -181,7 +181,7 @@ Public Class MySQL
 
         MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Connection Timeout=" + mTimeOut + ";Port=" + mPort + ";Encryption=" + mEncryption + ";default command timeout=" + mCommandTimeOut + ";Connection Timeout=" + mTimeOut + ";Protocol=" + mProtocol + ";CharSet=" + mCharSet + ";Ignore Prepare=" + mIgnorePrepare + ";"
         MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Connection Timeout=" + mTimeOut + ";Port=" + mPort + ";Protocol=" + mProtocol + ";Ignore Prepare=" + mIgnorePrepare + ";"
-        MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Port=" & mPort & ";Protocol=" + mProtocol + ";Ignore Prepare=" + mIgnorePrepare + ";"
+        MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Port=" & mPort & ";Protocol=" + mProtocol + ";"
         Return MySQLServerDetails
     End Function
     Public Function convertDate(ByVal rawDate As String) As String
@@ -1486,7 +1486,7 @@ Public Class MySQL
         Dim stLen As Integer
         Dim strtemp As String
         stLen = Len(Exp)
-        For i = 0 To stLen
+        For i = stLen - 1 To 0 Step -1
             If Mid(Exp, i + 1, 1) = " " Then
                 Exp = Left(Exp, i) & Right(Exp, Len(Exp) - i - 1)
             End If
@@ -1613,7 +1613,7 @@ Public Class MySQL
         Else
             Temp = Temp + ConvertDigit(Mid(MyNumber, 3))
         End If
-        Result = Trim(Temp)
+        Result = Strings.Trim(Temp)
         Return Result
     End Function
     Private Function ConvertTens(ByVal MyTens)

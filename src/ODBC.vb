@@ -58,9 +58,9 @@ Public Class ODBC
 
     Public Function loadGrid(ByVal Query As String, ByVal Grid As DataGridView) As Integer
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
 
         Try
             con.ConnectionString = mConnString
@@ -94,8 +94,8 @@ Public Class ODBC
     End Sub
 
     Public Function Insert(ByVal Host As String, ByVal User As String, ByVal Password As String, ByVal Database As String, ByVal Table As String, ByVal Fields() As String, ByVal Values() As String, ByVal Count As Integer) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
         Dim ins As String
         Dim i As Integer
 
@@ -126,8 +126,8 @@ Public Class ODBC
         End Try
     End Function
     Public Function Insert(ByVal Table As String, ByVal Fields() As String, ByVal Values() As String, ByVal Count As Integer) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
         Dim ins As String
         Dim i As Integer
 
@@ -165,15 +165,15 @@ Public Class ODBC
 
     Public Function SelectBool(ByVal Query As String) As Boolean
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection(mConnString)
-        Dim cmd As New Odbc.OdbcCommand
-        Dim da As Odbc.OdbcDataAdapter
+        Dim con As New OdbcConnection(mConnString)
+        Dim cmd As New OdbcCommand
+        Dim da As OdbcDataAdapter
 
         Try
             con.Open()
             cmd.Connection = con
             cmd.CommandText = Query
-            da = New Odbc.OdbcDataAdapter(cmd)
+            da = New OdbcDataAdapter(cmd)
             da.Fill(dt)
             Return dt.Rows(0)(0)
         Catch ex As Exception
@@ -188,8 +188,8 @@ Public Class ODBC
     End Function
 
     Public Function InsertS(ByVal Table As String, ByVal Fields() As String, ByVal Values() As String, ByVal Count As Integer) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
         Dim ins As String
         Dim i As Integer
 
@@ -232,9 +232,9 @@ Public Class ODBC
 
     Public Function SelectQ(ByVal Host As String, ByVal User As String, ByVal Password As String, ByVal Database As String, ByVal Query As String) As DataTable
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
 
         Try
             con.ConnectionString = mConnString
@@ -261,9 +261,9 @@ Public Class ODBC
 
     Public Function SelectString(ByVal Query As String) As String
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Try
             con.ConnectionString = mConnString
             con.Open()
@@ -291,9 +291,9 @@ Public Class ODBC
 
     Public Function SelectQ(ByVal ConnString As String, ByVal Query As String) As DataTable
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
 
         Try
             con.ConnectionString = ConnString
@@ -317,9 +317,9 @@ Public Class ODBC
     End Function
     Public Function SelectQ(ByVal Query As String) As DataTable
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
 
         Try
             con.ConnectionString = mConnString
@@ -348,9 +348,9 @@ Public Class ODBC
 
     Public Function SelectLong(ByVal Query As String) As Long
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Try
             con.ConnectionString = mConnString
             con.Open()
@@ -383,9 +383,9 @@ Public Class ODBC
 
     Public Function SelectInt(ByVal Query As String) As Integer
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Try
             con.ConnectionString = mConnString
             con.Open()
@@ -420,9 +420,9 @@ Public Class ODBC
 
     Public Function SelectSingle(ByVal Query As String) As Single
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Try
             con.ConnectionString = mConnString
             con.Open()
@@ -453,9 +453,9 @@ Public Class ODBC
 
     Public Function SelectDouble(ByVal Query As String) As Double
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Try
             con.ConnectionString = mConnString
             con.Open()
@@ -489,9 +489,9 @@ Public Class ODBC
 
     Public Function loadGrid(ByVal Host As String, ByVal User As String, ByVal Password As String, ByVal Database As String, ByVal Query As String, ByVal Grid As DataGridView) As DataTable
         Dim dt As New DataTable
-        Dim con As New Odbc.OdbcConnection(mConnString)
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection(mConnString)
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
 
         Try
             con.Open()
@@ -543,9 +543,9 @@ Public Class ODBC
     End Sub
 
     Public Function Update(ByVal ConnString As String, ByVal Query As String) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
         con.ConnectionString = ConnString
         Try
             con.Open()
@@ -567,9 +567,9 @@ Public Class ODBC
     End Function
 
     Public Function Update(ByVal Query As String) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
 
         con.ConnectionString = mConnString
         Try
@@ -591,9 +591,9 @@ Public Class ODBC
     End Function
 
     Public Function loadCBO(ByVal Table As String, ByVal Field As String, ByVal Combo As ComboBox, ByVal Where As String) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Dim str As String = "select " & Field & " from " & Table & Where
         con.ConnectionString = mConnString
         cmd.CommandText = "select " & Field & " from " & Table & Where
@@ -620,9 +620,9 @@ Public Class ODBC
     End Function
 
     Public Function loadCBO(ByVal Table As String, ByVal Field As String, ByVal Combo As ComboBox) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Dim str As String = "select " & Field & " from " & Table
         con.ConnectionString = mConnString
         cmd.CommandText = "select " & Field & " from " & Table
@@ -649,9 +649,9 @@ Public Class ODBC
     End Function
 
     Public Function loadCBO(ByVal Table As String, ByVal strField As String, ByVal intField As String, ByVal Combo As ComboBox, ByVal Where As String) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Combo.Items.Clear()
         Dim str As String = "select " & strField & "," & intField & " from " & Table & Where
         con.ConnectionString = mConnString
@@ -679,9 +679,9 @@ Public Class ODBC
     End Function
 
     Public Function loadCBO(ByVal Table As String, ByVal strField As String, ByVal intField As String, ByVal Combo As ComboBox) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Combo.Items.Clear()
         Dim str As String = "select " & strField & "," & intField & " from " & Table
         con.ConnectionString = mConnString
@@ -708,9 +708,9 @@ Public Class ODBC
     End Function
 
     Public Function loadCBO(ByVal Table As String, ByVal Field As String, ByVal Condition As String, ByVal Combo As ComboBox, ByVal cCode As Integer) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Dim str As String = "select " & Field & " from " & Table & " where " & Condition & " and ccode='" & cCode & "'"
         con.ConnectionString = mConnString
         cmd.CommandText = "select " & Field & " from " & Table & " where " & Condition & " and ccode='" & cCode & "'"
@@ -736,9 +736,9 @@ Public Class ODBC
     End Function
 
     Public Function loadListbox(ByVal Table As String, ByVal strField As String, ByVal intField As String, ByVal Combo As ListBox) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Dim str As String = "select " & strField & "," & intField & " from " & Table
         con.ConnectionString = mConnString
         cmd.CommandText = "select " & strField & "," & intField & " from " & Table
@@ -764,9 +764,9 @@ Public Class ODBC
     End Function
 
     Public Function loadListbox(ByVal Table As String, ByVal strField As String, ByVal intField As String, ByVal Combo As ListBox, ByVal Where As String) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Dim str As String = "select " & strField & "," & intField & " from " & Table & " where " & Where
         con.ConnectionString = mConnString
         cmd.CommandText = "select " & strField & "," & intField & " from " & Table & " where " & Where
@@ -792,9 +792,9 @@ Public Class ODBC
     End Function
 
     Public Function loadListbox(ByVal Table As String, ByVal Field As String, ByVal List As ListBox, ByVal cCode As Integer) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Dim str As String = "select " & Field & " from " & Table & " where ccode='" & cCode & "'"
         con.ConnectionString = mConnString
         cmd.CommandText = "select " & Field & " from " & Table & " where ccode='" & cCode & "'"
@@ -819,9 +819,9 @@ Public Class ODBC
         Return 0
     End Function
     Public Function loadListbox(ByVal Table As String, ByVal Field As String, ByVal List As ListBox) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Dim str As String = "select " & Field & " from " & Table & " "
         con.ConnectionString = mConnString
         cmd.CommandText = "select " & Field & " from " & Table & " "
@@ -847,9 +847,9 @@ Public Class ODBC
     End Function
 
     Public Function loadListbox(ByVal Table As String, ByVal Field As String, ByVal Condition As String, ByVal List As ListBox, ByVal cCode As Integer) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
-        Dim dr As Odbc.OdbcDataReader
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
+        Dim dr As OdbcDataReader
         Dim str As String = "select " & Field & " from " & Table & " where " & Condition & " and ccode='" & cCode & "'"
         con.ConnectionString = mConnString
         cmd.CommandText = "select " & Field & " from " & Table & " where " & Condition & " and ccode='" & cCode & "'"
@@ -876,9 +876,9 @@ Public Class ODBC
 
 
     Public Function UpdateS(ByVal Query As String) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
 
         con.ConnectionString = mConnString
         Try
@@ -931,9 +931,9 @@ Public Class ODBC
             i += 1
         End While
         upd = upd & Fields(i) & "=? where " & Where
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
         For j As Integer = 0 To i
             cmd.Parameters.AddWithValue("@p" & j, If(Values(j), ""))
         Next
@@ -968,9 +968,9 @@ Public Class ODBC
         End While
         upd = upd & Fields(i) & "=? "
 
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
         For j As Integer = 0 To i
             cmd.Parameters.AddWithValue("@p" & j, If(Values(j), ""))
         Next
@@ -997,9 +997,9 @@ Public Class ODBC
 
 
     Public Function Delete(ByVal ConnString As String, ByVal Query As String) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
         con.ConnectionString = ConnString
         Try
             con.Open()
@@ -1019,9 +1019,9 @@ Public Class ODBC
     End Function
 
     Public Function Delete(ByVal Query As String) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
 
         con.ConnectionString = mConnString
         Try
@@ -1042,9 +1042,9 @@ Public Class ODBC
     End Function
 
     Public Function DeleteS(ByVal ConnString As String, ByVal Query As String) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
         con.ConnectionString = ConnString
         Try
             con.Open()
@@ -1063,9 +1063,9 @@ Public Class ODBC
     End Function
 
     Public Function DeleteS(ByVal Query As String) As Integer
-        Dim con As New Odbc.OdbcConnection
-        Dim da As New Odbc.OdbcDataAdapter
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim da As New OdbcDataAdapter
+        Dim cmd As New OdbcCommand
 
         con.ConnectionString = mConnString
         Try
@@ -1086,10 +1086,10 @@ Public Class ODBC
 
     Public Sub writeXML(ByVal Path As String, ByVal Query As String)
         Dim ds As New DataSet
-        Dim con As New Odbc.OdbcConnection
-        Dim cmd As New Odbc.OdbcCommand
+        Dim con As New OdbcConnection
+        Dim cmd As New OdbcCommand
         cmd.CommandTimeout = 10000
-        Dim da As New Odbc.OdbcDataAdapter
+        Dim da As New OdbcDataAdapter
         Try
             con.ConnectionString = mConnString
             con.Open()
@@ -1113,7 +1113,7 @@ Public Class ODBC
 
     Public Function Trim(ByVal Exp As String) As String
         Dim i As Integer
-        For i = 0 To Len(Exp)
+        For i = Len(Exp) - 1 To 0 Step -1
             If Mid(Exp, i + 1, 1) = " " Then
                 Exp = Left(Exp, i) & Right(Exp, Len(Exp) - i - 1)
             End If
