@@ -573,7 +573,7 @@ Public Class MySQL
                 If IsDBNull(reader.GetValue(0)) Then
                     Return 0
                 Else
-                    value = reader.GetUInt64(0)
+                    value = reader.GetInt64(0)
                 End If
                 MySQLConnection.Close()
                 MySQLConnection.Dispose()

@@ -70,7 +70,7 @@ Public Class MySQLTests
     Public Sub ReadsOneValue()
         Assert.Equal("Ravi", Db.SelectString("select name from people where age = 45"))
         Assert.Equal(76, Db.SelectInt("select sum(age) from people"))
-        Assert.Equal(5000000000L, Db.SelectLong("select 5000000000"))
+        Assert.Equal(-5000000000L, Db.SelectLong("select -5000000000"))
         Assert.Equal(55.5!, Db.SelectSingle("select weight from people where name = 'Asha'"))
         Assert.Equal(72.25, Db.SelectDouble("select weight from people where name = 'Ravi'"))
         Assert.Equal(#1/2/1980#, Db.SelectDate("select born from people where name = 'Ravi'"))
