@@ -7,12 +7,6 @@ Public Class MyList
         mItemData = ItemData
     End Sub
 
-    Public ReadOnly Property Name As String
-        Get
-            Return mName
-        End Get
-    End Property
-
     Public ReadOnly Property ItemData As Integer
         Get
             Return mItemData

@@ -1,10 +1,11 @@
 ' UDBF.Access on an SQLite file, through the OleDb stand-in in stubs/.
 Public Class AccessTests
-    Private ReadOnly FilePath As String = Path.Combine(Path.GetTempPath(), "udbf-tests", "accounts.db")
+    Private ReadOnly FilePath As String
     Private ReadOnly Db As UDBF.Access
 
     Public Sub New()
         UseWorkFolder()
+        FilePath = Path.GetFullPath("accounts.db")
         File.Delete(FilePath)
         Db = New UDBF.Access(New Form, FilePath)
         Db.updateS("create table party (acode integer primary key, name text, ccode integer, joined date, active integer, limitamt double)")
