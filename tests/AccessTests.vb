@@ -80,12 +80,12 @@ Public Class AccessTests
         Dim Combo As New ComboBox
         Db.loadCBO("party", "name", Combo)
         Db.loadCBO("party", "name", "acode", Combo)
-        Assert.Equal({"Asha", "Ravi"}, Combo.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Asha", "Ravi"}, Shown(Combo.Items))
         Assert.Equal(2, DirectCast(Combo.Items(1), UDBF.MyList).ItemData)
         Db.loadCBO("party", "name", "acode", Combo, " where ccode = 7")
         Assert.Equal(1, DirectCast(Combo.Items.Cast(Of Object).Single(), UDBF.MyList).ItemData)
         Db.loadCBO("party", "name", Combo, " where ccode = 8")
-        Assert.Equal({"Ravi"}, Combo.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Ravi"}, Shown(Combo.Items))
 
         Dim List As New ListBox
         Db.loadListBox("party", "name", "acode", List)
@@ -94,7 +94,7 @@ Public Class AccessTests
         Db.loadList("party", "name", List)
         Db.loadList("party", "name", List, "where ccode = 8")
         Db.loadList("select name from party where ccode = 7", List)
-        Assert.Equal({"Ravi", "Asha", "Asha", "Ravi", "Ravi", "Asha"}, List.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Ravi", "Asha", "Asha", "Ravi", "Ravi", "Asha"}, Shown(List.Items))
         Assert.Equal(2, DirectCast(List.Items(0), UDBF.MyList).ItemData)
     End Sub
 

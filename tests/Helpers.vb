@@ -45,6 +45,11 @@ Public Module Helpers
         Return Said
     End Function
 
+    ' The text that a ComboBox or ListBox shows for each of its items.
+    Public Function Shown(ByVal Items As IEnumerable) As String()
+        Return Items.Cast(Of Object)().Select(Function(Item) Item.ToString()).ToArray()
+    End Function
+
     Public Function TodaysLog() As String
         Dim Name As String = "log" & Date.Now.Day & Date.Now.Month & Date.Now.Year & ".txt"
         Return If(File.Exists(Name), File.ReadAllText(Name), "")

@@ -107,31 +107,31 @@ Public Class MySQLTests
     Public Sub FillsComboAndListBoxes()
         Dim Combo As New ComboBox
         Db.loadCBO("people", "name", Combo)
-        Assert.Equal({"Asha", "Ravi"}, Combo.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Asha", "Ravi"}, Shown(Combo.Items))
         Db.loadCBO("people", "name", Combo, " where age > 40")
-        Assert.Equal({"Ravi"}, Combo.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Ravi"}, Shown(Combo.Items))
         Combo.Items.Clear()
         Db.loadCBO("people", "name", "id", Combo)
         Db.loadCBO("people", "name", "id", Combo, " where age > 40")
-        Assert.Equal({"Asha", "Ravi", "Ravi"}, Combo.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Asha", "Ravi", "Ravi"}, Shown(Combo.Items))
         Assert.Equal(2, DirectCast(Combo.Items(2), UDBF.MyList).ItemData)
 
         Db.RunCommand("alter table people add ccode int")
         Db.RunCommand("update people set ccode = 7 where name = 'Ravi'")
         Combo.Items.Clear()
         Db.loadCBO("people", "name", "age > 20", Combo, 7)
-        Assert.Equal({"Ravi"}, Combo.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Ravi"}, Shown(Combo.Items))
 
         Dim List As New ListBox
         Db.loadListbox("people", "name", List)
         Db.loadListbox("people", "name", "age > 20", List, 7)
         Db.loadListbox("people", "name", List, 1)
-        Assert.Equal({"Asha", "Ravi", "Ravi", "Asha", "Ravi"}, List.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Asha", "Ravi", "Ravi", "Asha", "Ravi"}, Shown(List.Items))
         List.Items.Clear()
         Db.loadListbox("people", "name", "id", List)
         Db.loadListbox("people", "name", "id", List, "age > 40")
         Db.loadCBO("people", "name", "id", List, " where age < 40")
-        Assert.Equal({"Asha", "Ravi", "Ravi", "Asha"}, List.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Asha", "Ravi", "Ravi", "Asha"}, Shown(List.Items))
         Assert.Equal(1, DirectCast(List.Items(3), UDBF.MyList).ItemData)
     End Sub
 

@@ -97,15 +97,15 @@ Public Class ODBCTests
     Public Sub FillsComboAndListBoxes()
         Dim Combo As New ComboBox
         Db.loadCBO("stock", "name", Combo)
-        Assert.Equal({"Pen", "Ink"}, Combo.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Pen", "Ink"}, Shown(Combo.Items))
         Db.loadCBO("stock", "name", Combo, " where qty < 5")
-        Assert.Equal({"Ink"}, Combo.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Ink"}, Shown(Combo.Items))
         Db.loadCBO("stock", "name", "qty > 0", Combo, 7)
-        Assert.Equal({"Ink", "Pen"}, Combo.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Ink", "Pen"}, Shown(Combo.Items))
         Db.loadCBO("stock", "name", "id", Combo)
         Assert.Equal(2, DirectCast(Combo.Items(1), UDBF.MyList).ItemData)
         Db.loadCBO("stock", "name", "id", Combo, " where qty > 5")
-        Assert.Equal({"Pen"}, Combo.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Pen"}, Shown(Combo.Items))
         Assert.Equal(1, DirectCast(Combo.Items(0), UDBF.MyList).ItemData)
 
         Dim List As New ListBox
@@ -114,7 +114,7 @@ Public Class ODBCTests
         Db.loadListbox("stock", "name", "qty > 5", List, 7)
         Db.loadListbox("stock", "name", "id", List)
         Db.loadListbox("stock", "name", "id", List, "qty < 5")
-        Assert.Equal({"Pen", "Ink", "Ink", "Pen", "Pen", "Ink", "Ink"}, List.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+        Assert.Equal({"Pen", "Ink", "Ink", "Pen", "Pen", "Ink", "Ink"}, Shown(List.Items))
         Assert.Equal(2, DirectCast(List.Items(6), UDBF.MyList).ItemData)
     End Sub
 
