@@ -361,7 +361,7 @@ Public Class ODBC
                 If IsDBNull(dr.GetValue(0)) Then
                     Return 0
                 End If
-                Dim a As Long = dr.GetInt64(0)
+                Dim a As Long = dr.GetValue(0)
                 con.Close()
                 con.Dispose()
                 Return a

@@ -61,6 +61,7 @@ Public Class ODBCTests
         Assert.Equal("Ink", Db.SelectString("select name from stock where qty = 4"))
         Assert.Equal(14, Db.SelectInt("select sum(qty) from stock"))
         Assert.Equal(-5000000000L, Db.SelectLong("select -5000000000"))
+        Dialogs(Sub() Assert.Equal(14L, Db.SelectLong("select sum(qty) from stock")))
         Assert.Equal(2.5!, Db.SelectSingle("select price from stock where name = 'Pen'"))
         Assert.Equal(12.75, Db.SelectDouble("select price from stock where name = 'Ink'"))
         Assert.True(Db.SelectBool("select instock from stock where name = 'Pen'"))
