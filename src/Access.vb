@@ -43,6 +43,7 @@ Public Class Access
 
     Private Sub EnterkeyHandler()
         For Each c As Control In mForm.Controls
+            AddHandler c.KeyDown, AddressOf Me.Enter_KeyDown
             For Each xy As Control In c.Controls
                 AddHandler xy.KeyDown, AddressOf Me.Enter_KeyDown
             Next
@@ -110,7 +111,7 @@ Public Class Access
     End Function
 
     Public Function getConnstring() As String
-        Dim con As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Me.FileName & ""
+        Dim con As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Me.FileName & ";Jet OLEDB:Database Password=" & Me.Password
         Return con
     End Function
 
@@ -348,6 +349,9 @@ Public Class Access
             MsgBox(Query)
             conn.Dispose()
             conn.Close()
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
         Return 0
     End Function
@@ -364,6 +368,9 @@ Public Class Access
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             MsgBox(Query)
+            conn.Dispose()
+            conn.Close()
+        Finally
             conn.Dispose()
             conn.Close()
         End Try
@@ -450,6 +457,9 @@ Public Class Access
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             MsgBox(Query)
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
         Return Result
     End Function
@@ -467,7 +477,7 @@ Public Class Access
             da = New OleDbDataAdapter(cmd)
             da.Fill(Result)
             If IsDBNull(Result.Rows(0).Item(0)) Then
-                Return CDate("00/00/00")
+                Return Date.MinValue
             End If
             Return Result.Rows(0).Item(0)
 
@@ -549,7 +559,7 @@ Public Class Access
             da = New OleDbDataAdapter(cmd)
             da.Fill(Result)
             If IsDBNull(Result.Rows(0).Item(0)) Then
-                Return 0
+                Return ""
             End If
             Return Result.Rows(0).Item(0)
 
@@ -641,6 +651,9 @@ Public Class Access
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             MsgBox(Query)
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
         Return 0
     End Function
@@ -668,6 +681,9 @@ Public Class Access
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             MsgBox(Query)
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
         Return 0
     End Function
@@ -694,6 +710,9 @@ Public Class Access
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             MsgBox(Query)
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
         Return 0
     End Function
@@ -720,6 +739,9 @@ Public Class Access
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             MsgBox(cmd.CommandText)
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
         Return 0
     End Function
@@ -831,7 +853,7 @@ Public Class Access
 #Region "Log Files"
     Public Sub Log(ByVal Message As String)
         Try
-            Dim fl As String = "log" & Date.Now.Date.Day & Date.Now.Date.Month & Date.Now.Date.Year & ".txt"
+            Dim fl As String = "log" & Date.Now.Date.ToString("ddMMyyyy") & ".txt"
             Dim str As New System.IO.StreamWriter(fl, True)
             str.WriteLine(Message)
             str.Close()

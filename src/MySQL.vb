@@ -181,7 +181,7 @@ Public Class MySQL
 
         MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Connection Timeout=" + mTimeOut + ";Port=" + mPort + ";Encryption=" + mEncryption + ";default command timeout=" + mCommandTimeOut + ";Connection Timeout=" + mTimeOut + ";Protocol=" + mProtocol + ";CharSet=" + mCharSet + ";Ignore Prepare=" + mIgnorePrepare + ";"
         MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Connection Timeout=" + mTimeOut + ";Port=" + mPort + ";Protocol=" + mProtocol + ";Ignore Prepare=" + mIgnorePrepare + ";"
-        MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Port=" & mPort & ";Protocol=" + mProtocol + ";"
+        MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Connection Timeout=" + mTimeOut + ";Port=" & mPort & ";default command timeout=" + mCommandTimeOut + ";Protocol=" + mProtocol + ";CharSet=" + mCharSet + ";"
         Return MySQLServerDetails
     End Function
     Public Function convertDate(ByVal rawDate As String) As String
@@ -222,6 +222,7 @@ Public Class MySQL
             MySQLConnection.Close()
             MySQLConnection.Dispose()
 
+            Return 0
         Finally
             MySQLConnection.Close()
             MySQLConnection.Dispose()
@@ -285,6 +286,7 @@ Public Class MySQL
             End If
             Log(vbNewLine + "Error :" + ex.StackTrace + vbNewLine + "Details :" + ex.Message + vbNewLine + "Query String :" + Query)
 
+            Return 0
         Finally
             MySQLConnection.Close()
             MySQLConnection.Dispose()
@@ -326,6 +328,7 @@ Public Class MySQL
             MySQLCommand.CommandText = strSql
             MySQLCommand.ExecuteNonQuery()
             MsgBox("Record Added Successfully")
+            Return 1
 
         Catch ex As Exception
             If mNotify Then
@@ -366,6 +369,7 @@ Public Class MySQL
             MySQLCommand.CommandText = strSql
             MySQLCommand.ExecuteNonQuery()
             MsgBox("Record Added Successfully")
+            Return 1
 
         Catch ex As Exception
             If mNotify Then
@@ -408,7 +412,7 @@ Public Class MySQL
             MySQLCommand.Connection = MySQLConnection
             MySQLCommand.CommandText = strSql
             MySQLCommand.ExecuteNonQuery()
-
+            Return 1
         Catch ex As Exception
             If mNotify Then
                 MsgBox(ex.Message)
@@ -433,7 +437,7 @@ Public Class MySQL
         Dim MySQLCommand As New MySqlClient.MySqlCommand
 
         Try
-            MySQLConnection.ConnectionString = getConnString()
+            MySQLConnection.ConnectionString = "host=" + Host + ";user id=" + User + ";password=" + Password + ";database=" + Database + ";"
             MySQLCommand.CommandText = Query
             SqlDataAdapter.SelectCommand = MySQLCommand
             SqlDataAdapter.SelectCommand.Connection = MySQLConnection
@@ -723,7 +727,7 @@ Public Class MySQL
 
     Public Function loadGrid(ByVal Host As String, ByVal User As String, ByVal Password As String, ByVal Database As String, ByVal Query As String, ByVal Grid As DataGridView) As DataTable
         Dim dtTable As New DataTable
-        Dim MySQLConnection As New MySqlConnection(getConnString())
+        Dim MySQLConnection As New MySqlConnection("host=" + Host + ";user id=" + User + ";password=" + Password + ";database=" + Database + ";")
         Dim SqlDataAdapter As New MySqlClient.MySqlDataAdapter
         Dim MySQLCommand As New MySqlClient.MySqlCommand
 
@@ -815,6 +819,9 @@ Public Class MySQL
             conn.Close()
             conn.Dispose()
             Return -1
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
     End Function
 
@@ -839,6 +846,9 @@ Public Class MySQL
             End If
             Log(vbNewLine + "Error :" + ex.StackTrace + vbNewLine + "Details :" + ex.Message + vbNewLine + "Query String :" + Query)
             Return -1
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
     End Function
     Public Function loadCBO(ByVal Table As String, ByVal Field As String, ByVal Combo As ComboBox, ByVal Where As String) As Integer
@@ -1247,6 +1257,7 @@ Public Class MySQL
     End Sub
     Private Sub EnterkeyHandler()
         For Each control As Control In mForm.Controls
+            AddHandler control.KeyDown, AddressOf Enter_KeyDown
             For Each control1 As Control In control.Controls
                 AddHandler control1.KeyDown, AddressOf Enter_KeyDown
             Next
@@ -1356,6 +1367,9 @@ Public Class MySQL
             End If
             Log(vbNewLine + "Error :" + ex.StackTrace + vbNewLine + "Details :" + ex.Message + vbNewLine + "Query String :" + Query)
             Return (-1)
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
     End Function
     Public Function Delete(ByVal Query As String) As Integer
@@ -1377,6 +1391,9 @@ Public Class MySQL
             End If
             Log(vbNewLine + "Error :" + ex.StackTrace + vbNewLine + "Details :" + ex.Message + vbNewLine + "Query String :" + Query)
             Return (-1)
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
     End Function
     Public Function DeleteS(ByVal ConnString As String, ByVal Query As String) As Integer
@@ -1398,6 +1415,9 @@ Public Class MySQL
             End If
             Log(vbNewLine + "Error :" + ex.StackTrace + vbNewLine + "Details :" + ex.Message + vbNewLine + "Query String :" + Query)
             Return (-1)
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
     End Function
     Public Function DeleteS(ByVal Query As String) As Integer
@@ -1419,6 +1439,9 @@ Public Class MySQL
             End If
             Log(vbNewLine + "Error :" + ex.StackTrace + vbNewLine + "Details :" + ex.Message + vbNewLine + "Query String :" + Query)
             Return (-1)
+        Finally
+            conn.Dispose()
+            conn.Close()
         End Try
     End Function
 
@@ -1433,7 +1456,7 @@ Public Class MySQL
             Dim Adapter As New MySqlDataAdapter(MySQLCommand)
 
             Adapter.Fill(dtTable)
-            If IsDBNull(dtTable.Rows(0)(0)) Then
+            If dtTable.Rows.Count = 0 OrElse IsDBNull(dtTable.Rows(0)(0)) Then
                 Return Date.MinValue
             End If
             Return dtTable.Rows(0)(0)
@@ -1695,7 +1718,7 @@ Public Class MySQL
     End Function
 
     Public Sub Log(ByVal Message As String)
-        Dim logFile As String = "log" + CStr(DateTime.Now.Date.Day) + CStr(DateTime.Now.Date.Month) + CStr(DateTime.Now.Date.Year) + ".txt"
+        Dim logFile As String = "log" + DateTime.Now.Date.ToString("ddMMyyyy") + ".txt"
         Try
 
             Dim outputFile As StreamWriter = New StreamWriter(logFile, True)

@@ -41,6 +41,16 @@ Public Class ODBC
         End Set
     End Property
 
+    ' The driver or DSN of ConnString, with the server, database and account that a caller names.
+    Private Function getConnString(ByVal Host As String, ByVal User As String, ByVal Password As String, ByVal Database As String) As String
+        Dim Builder As New OdbcConnectionStringBuilder(mConnString)
+        Builder("Server") = Host
+        Builder("Database") = Database
+        Builder("Uid") = User
+        Builder("Pwd") = Password
+        Return Builder.ConnectionString
+    End Function
+
     Public Function getCompCode() As Integer
         Return SelectDouble("select ccode from master")
     End Function
@@ -84,7 +94,7 @@ Public Class ODBC
         Dim fName As String
         Dim m_Stream As StreamWriter
         Try
-            fName = "log" & System.DateTime.Now.Date.Day & System.DateTime.Now.Date.Month & System.DateTime.Now.Date.Year & ".txt"
+            fName = "log" & System.DateTime.Now.Date.ToString("ddMMyyyy") & ".txt"
             m_Stream = New StreamWriter(fName, True)
             m_Stream.WriteLine(Message)
             m_Stream.Close()
@@ -99,7 +109,7 @@ Public Class ODBC
         Dim ins As String
         Dim i As Integer
 
-        con.ConnectionString = "host=" & Host & ";user id=" & User & ";password=" & Password & ";database=" & Database & ";"
+        con.ConnectionString = getConnString(Host, User, Password, Database)
         ins = "insert into " & Table & "("
         For i = 0 To Count - 2
             ins = ins & Fields(i) & ","
@@ -118,11 +128,15 @@ Public Class ODBC
             cmd.CommandText = ins
             cmd.ExecuteNonQuery()
             MsgBox("Record Added Successfully")
+            Return 1
         Catch ex As Exception
             If mNotify Then
                 MsgBox(ex.Message)
             End If
             Log(vbNewLine & "Error :" & ex.StackTrace & vbNewLine & "Details :" & ex.Message & vbNewLine & "Query String :" & ins)
+        Finally
+            con.Dispose()
+            con.Close()
         End Try
     End Function
     Public Function Insert(ByVal Table As String, ByVal Fields() As String, ByVal Values() As String, ByVal Count As Integer) As Integer
@@ -150,6 +164,7 @@ Public Class ODBC
             cmd.CommandText = ins
             cmd.ExecuteNonQuery()
             MsgBox("Record Added Successfully")
+            Return 1
         Catch ex As Exception
             If mNotify Then
                 MsgBox(ex.Message)
@@ -237,7 +252,7 @@ Public Class ODBC
         Dim cmd As New OdbcCommand
 
         Try
-            con.ConnectionString = mConnString
+            con.ConnectionString = getConnString(Host, User, Password, Database)
             cmd.CommandText = Query
 
             da.SelectCommand = cmd
@@ -489,7 +504,7 @@ Public Class ODBC
 
     Public Function loadGrid(ByVal Host As String, ByVal User As String, ByVal Password As String, ByVal Database As String, ByVal Query As String, ByVal Grid As DataGridView) As DataTable
         Dim dt As New DataTable
-        Dim con As New OdbcConnection(mConnString)
+        Dim con As New OdbcConnection(getConnString(Host, User, Password, Database))
         Dim da As New OdbcDataAdapter
         Dim cmd As New OdbcCommand
 
@@ -563,6 +578,9 @@ Public Class ODBC
             con.Close()
             con.Dispose()
             Return (-1)
+        Finally
+            con.Dispose()
+            con.Close()
         End Try
     End Function
 
@@ -586,6 +604,9 @@ Public Class ODBC
             End If
             Log(vbNewLine & "Error :" & ex.StackTrace & vbNewLine & "Details :" & ex.Message & vbNewLine & "Query String :" & Query)
             Return (-1)
+        Finally
+            con.Dispose()
+            con.Close()
         End Try
 
     End Function
@@ -910,6 +931,7 @@ Public Class ODBC
         Dim Contr As Control
         Dim InnerContr As Control
         For Each Contr In mForm.Controls
+            AddHandler Contr.KeyDown, AddressOf Enter_KeyDown
             For Each InnerContr In Contr.Controls
                 AddHandler InnerContr.KeyDown, AddressOf Enter_KeyDown
             Next
@@ -1015,6 +1037,9 @@ Public Class ODBC
             End If
             Log(vbNewLine & "Error :" & ex.StackTrace & vbNewLine & "Details :" & ex.Message & vbNewLine & "Query String :" & Query)
             Return (-1)
+        Finally
+            con.Dispose()
+            con.Close()
         End Try
     End Function
 
@@ -1038,6 +1063,9 @@ Public Class ODBC
             End If
             Log(vbNewLine & "Error :" & ex.StackTrace & vbNewLine & "Details :" & ex.Message & vbNewLine & "Query String :" & Query)
             Return (-1)
+        Finally
+            con.Dispose()
+            con.Close()
         End Try
     End Function
 
@@ -1059,6 +1087,9 @@ Public Class ODBC
             End If
             Log(vbNewLine & "Error :" & ex.StackTrace & vbNewLine & "Details :" & ex.Message & vbNewLine & "Query String :" & Query)
             Return (-1)
+        Finally
+            con.Dispose()
+            con.Close()
         End Try
     End Function
 
@@ -1081,6 +1112,9 @@ Public Class ODBC
             End If
             Log(vbNewLine & "Error :" & ex.StackTrace & vbNewLine & "Details :" & ex.Message & vbNewLine & "Query String :" & Query)
             Return (-1)
+        Finally
+            con.Dispose()
+            con.Close()
         End Try
     End Function
 

@@ -13,13 +13,23 @@ Public Class AccessTests
         Db.InsertS("party", {"acode", "name", "ccode", "joined", "active", "limitamt"}, {"2", "Ravi", "8", "2025-04-01", "0", "250"}, 6)
     End Sub
 
+    ' How many handles this process holds open on the file: one for each connection left open.
+    Private Function OpenHandles() As Integer
+        Dim Lister As Process = Process.Start(New ProcessStartInfo("find", "/proc/" & Process.GetCurrentProcess().Id & "/fd -lname " & FilePath) With {.RedirectStandardOutput = True, .UseShellExecute = False})
+        Dim Found As String = Lister.StandardOutput.ReadToEnd()
+        Lister.WaitForExit()
+        Return Found.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Length
+    End Function
+
     <Fact>
     Public Sub ConnectsToAFile()
         Dim Other As New UDBF.Access(New Form)
         Other.FileName = FilePath
-        Assert.Equal("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FilePath, Other.getConnstring())
+        Assert.Equal("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FilePath & ";Jet OLEDB:Database Password=", Other.getConnstring())
         Assert.Equal(2, Other.SelectInt("select count(*) from party"))
-        Assert.Equal(2, New UDBF.Access(New Form, FilePath, "secret").SelectInt("select count(*) from party"))
+        Dim Guarded As New UDBF.Access(New Form, FilePath, "secret")
+        Assert.EndsWith(";Jet OLEDB:Database Password=secret", Guarded.getConnstring())
+        Assert.Equal(2, Guarded.SelectInt("select count(*) from party"))
     End Sub
 
     <Fact>
@@ -28,6 +38,7 @@ Public Class AccessTests
         Assert.Equal("Asha K", Db.SelectString("select name from party where acode = 1"))
         Assert.Empty(Dialogs(Sub() Db.updateS("update party set name = 'Asha M' where acode = 1")))
         Assert.Equal("Asha M", Db.SelectString("select name from party where acode = 1"))
+        Assert.Equal(0, OpenHandles())
     End Sub
 
     <Fact>
@@ -62,7 +73,8 @@ Public Class AccessTests
         Assert.Equal(#4/1/2026#, Db.SelectDate("select joined from party where acode = 1"))
         Assert.True(Db.SelectBool("select active from party where acode = 1"))
         Assert.False(Db.SelectBool("select active from party where acode = 2"))
-        Assert.Equal("0", Db.SelectString("select null"))
+        Assert.Equal("", Db.SelectString("select null"))
+        Assert.Empty(Dialogs(Sub() Assert.Equal(Date.MinValue, Db.SelectDate("select null"))))
         Assert.Equal(0, Db.SelectInt("select null"))
         Assert.Equal(0.0, Db.SelectDouble("select null"))
     End Sub
@@ -73,6 +85,7 @@ Public Class AccessTests
         Dim Grid As New DataGridView
         Db.loadGrid("select name, ccode from party", Grid)
         Assert.Equal(2, DirectCast(Grid.DataSource, DataTable).Rows.Count)
+        Assert.Equal(0, OpenHandles())
     End Sub
 
     <Fact>
@@ -96,6 +109,7 @@ Public Class AccessTests
         Db.loadList("select name from party where ccode = 7", List)
         Assert.Equal({"Ravi", "Asha", "Asha", "Ravi", "Ravi", "Asha"}, Shown(List.Items))
         Assert.Equal(2, DirectCast(List.Items(0), UDBF.MyList).ItemData)
+        Assert.Equal(0, OpenHandles())
     End Sub
 
     <Fact>

@@ -50,8 +50,15 @@ Public Module Helpers
         Return Items.Cast(Of Object)().Select(Function(Item) Item.ToString()).ToArray()
     End Function
 
+    ' How many connections the test account holds on the server: it sees only its own. A connection
+    ' that ODBC closes takes a moment to leave the list.
+    Public Function ServerConnections() As Integer
+        Threading.Thread.Sleep(300)
+        Return New UDBF.MySQL(Host, Database, User, Password).SelectInt("select count(*) from information_schema.processlist")
+    End Function
+
     Public Function TodaysLog() As String
-        Dim Name As String = "log" & Date.Now.Day & Date.Now.Month & Date.Now.Year & ".txt"
+        Dim Name As String = "log" & Date.Now.ToString("ddMMyyyy") & ".txt"
         Return If(File.Exists(Name), File.ReadAllText(Name), "")
     End Function
 End Module

@@ -23,7 +23,8 @@ Public Class MySQLTests
 
     <Fact>
     Public Sub RunsStatements()
-        Db.RunCommand("update people set age = 32 where name = 'Asha'")
+        Dim Before As Integer = ServerConnections()
+        Assert.Equal(1, Db.RunCommand("update people set age = 32 where name = 'Asha'"))
         Assert.Equal(32, Db.SelectInt("select age from people where name = 'Asha'"))
         Assert.Equal({"Updation Successful"}, Dialogs(Sub() Db.Update("update people set age = 33 where name = 'Asha'")))
         Assert.Equal(33, Db.SelectInt("select age from people where name = 'Asha'"))
@@ -36,14 +37,17 @@ Public Class MySQLTests
         Db.ResetCounter("people")
         Db.InsertS("people", {"name"}, {"Meena"}, 1)
         Assert.Equal(1, Db.SelectInt("select id from people where name = 'Meena'"))
+        Assert.Equal(Before, ServerConnections())
     End Sub
 
     <Fact>
     Public Sub InsertsFromFieldsAndValues()
-        Assert.Equal({"Record Added Successfully"}, Dialogs(Sub() Db.Insert("people", {"name", "age"}, {"O'Neil", "50"}, 2)))
+        Assert.Equal({"Record Added Successfully"}, Dialogs(Sub() Assert.Equal(1, Db.Insert("people", {"name", "age"}, {"O'Neil", "50"}, 2))))
         Assert.Equal(50, Db.SelectInt("select age from people where name = 'O''Neil'"))
-        Dialogs(Sub() Db.Insert(Host, User, Password, Database, "people", {"name", "age"}, {"Kiran", "27"}, 2))
+        Dialogs(Sub() Assert.Equal(1, Db.Insert(Host, User, Password, Database, "people", {"name", "age"}, {"Kiran", "27"}, 2)))
         Assert.Equal(27, Db.SelectInt("select age from people where name = 'Kiran'"))
+        Assert.Equal(1, Db.InsertS("people", {"id", "name"}, {"9", "Nila"}, 2))
+        Dialogs(Sub() Assert.Equal(0, Db.InsertS("people", {"id", "name"}, {"9", "Nila"}, 2)))
     End Sub
 
     <Fact>
@@ -59,11 +63,13 @@ Public Class MySQLTests
     Public Sub Deletes()
         Db.InsertS("people", {"name"}, {"Kiran"}, 1)
         Db.InsertS("people", {"name"}, {"Meena"}, 1)
+        Dim Before As Integer = ServerConnections()
         Assert.Equal({"Delete Successful"}, Dialogs(Sub() Db.Delete("delete from people where name = 'Asha'")))
         Assert.Equal(0, Db.DeleteS("delete from people where name = 'Ravi'"))
         Dialogs(Sub() Db.Delete(Db.getConnString(), "delete from people where name = 'Kiran'"))
         Db.DeleteS(Db.getConnString(), "delete from people where name = 'Meena'")
         Assert.Equal(0, Db.SelectInt("select count(*) from people"))
+        Assert.Equal(Before, ServerConnections())
     End Sub
 
     <Fact>
@@ -86,6 +92,7 @@ Public Class MySQLTests
         Assert.Equal(0.0!, Db.SelectSingle("select null"))
         Assert.Equal(0.0, Db.SelectDouble("select null"))
         Assert.Equal(Date.MinValue, Db.SelectDate("select born from people where born is null union select null"))
+        Assert.Empty(Dialogs(Sub() Assert.Equal(Date.MinValue, Db.SelectDate("select born from people where id = 0"))))
         Db.DeleteS("delete from people")
         Assert.Equal("0", Db.getMaxValue("people", "id"))
     End Sub
@@ -94,11 +101,12 @@ Public Class MySQLTests
     Public Sub ReadsAWholeResult()
         Assert.Equal(2, Db.SelectQ("select * from people").Rows.Count)
         Assert.Equal("Asha", Db.SelectQ(Db.getConnString(), "select name from people order by id").Rows(0)(0))
-        Assert.Equal(1, Db.SelectQ(Host, User, Password, Database, "select name from people where age > 40").Rows.Count)
+        Dim Elsewhere As New UDBF.MySQL(Host, "information_schema", User, Password) With {.LogNotify = False}
+        Assert.Equal(1, Elsewhere.SelectQ(Host, User, Password, Database, "select name from people where age > 40").Rows.Count)
         Dim Grid As New DataGridView
         Db.loadGrid("select name, age from people", Grid)
         Assert.Equal(2, DirectCast(Grid.DataSource, DataTable).Rows.Count)
-        Dim Table As DataTable = Db.loadGrid(Host, User, Password, Database, "select name from people where age > 40", Grid)
+        Dim Table As DataTable = Elsewhere.loadGrid(Host, User, Password, Database, "select name from people where age > 40", Grid)
         Assert.Same(Table, Grid.DataSource)
         Assert.Equal("Ravi", Table.Rows(0)(0))
     End Sub
@@ -151,7 +159,7 @@ Public Class MySQLTests
     <Fact>
     Public Sub ReportsAFailedStatement()
         Dim Before As Integer = TodaysLog().Length
-        Dim Said As List(Of String) = Dialogs(Sub() Db.RunCommand("update nosuchtable set a = 1"))
+        Dim Said As List(Of String) = Dialogs(Sub() Assert.Equal(0, Db.RunCommand("update nosuchtable set a = 1")))
         Assert.Contains("nosuchtable", Said.Single())
         Dim Logged As String = TodaysLog().Substring(Before)
         Assert.Contains("Error :", Logged)

@@ -20,20 +20,25 @@ Public Class ODBCTests
 
     <Fact>
     Public Sub RunsStatements()
+        Dim Before As Integer = ServerConnections()
         Assert.Equal({"Updation Successful"}, Dialogs(Sub() Db.Update("update stock set qty = 11 where name = 'Pen'")))
         Assert.Equal(11, Db.SelectInt("select qty from stock where name = 'Pen'"))
         Assert.Empty(Dialogs(Sub() Assert.Equal(0, Db.UpdateS("update stock set qty = 12 where name = 'Pen'"))))
         Assert.Equal(12, Db.SelectInt("select qty from stock where name = 'Pen'"))
         Dialogs(Sub() Db.Update(OdbcConnString, "update stock set qty = 13 where name = 'Pen'"))
         Assert.Equal(13, Db.SelectInt("select qty from stock where name = 'Pen'"))
+        Assert.Equal(Before, ServerConnections())
     End Sub
 
     <Fact>
     Public Sub InsertsFromFieldsAndValues()
-        Assert.Equal({"Record Added Successfully"}, Dialogs(Sub() Db.Insert("stock", {"name", "qty"}, {"O'Neil's", "3"}, 2)))
+        Assert.Equal({"Record Added Successfully"}, Dialogs(Sub() Assert.Equal(1, Db.Insert("stock", {"name", "qty"}, {"O'Neil's", "3"}, 2))))
         Assert.Equal(3, Db.SelectInt("select qty from stock where name = 'O''Neil''s'"))
         Assert.Empty(Dialogs(Sub() Assert.Equal(1, Db.InsertS("stock", {"name"}, {"Nib"}, 1))))
         Assert.Equal("Nib", Db.SelectString("select name from stock where id = 4"))
+        Dialogs(Sub() Assert.Equal(1, Db.Insert(Host, User, Password, Database, "stock", {"name", "qty"}, {"Cap", "27"}, 2)))
+        Assert.Equal(27, Db.SelectInt("select qty from stock where name = 'Cap'"))
+        Dialogs(Sub() Assert.Equal(0, Db.Insert("stock", {"id", "name"}, {"4", "Nib"}, 2)))
     End Sub
 
     <Fact>
@@ -49,11 +54,13 @@ Public Class ODBCTests
     Public Sub Deletes()
         Db.InsertS("stock", {"name"}, {"Nib"}, 1)
         Db.InsertS("stock", {"name"}, {"Cap"}, 1)
+        Dim Before As Integer = ServerConnections()
         Assert.Equal({"Delete Successful"}, Dialogs(Sub() Db.Delete("delete from stock where name = 'Pen'")))
         Assert.Equal(0, Db.DeleteS("delete from stock where name = 'Ink'"))
         Dialogs(Sub() Db.Delete(OdbcConnString, "delete from stock where name = 'Nib'"))
         Db.DeleteS(OdbcConnString, "delete from stock where name = 'Cap'")
         Assert.Equal(0, Db.SelectInt("select count(*) from stock"))
+        Assert.Equal(Before, ServerConnections())
     End Sub
 
     <Fact>
@@ -85,11 +92,12 @@ Public Class ODBCTests
     Public Sub ReadsAWholeResult()
         Assert.Equal(2, Db.SelectQ("select * from stock").Rows.Count)
         Assert.Equal("Pen", Db.SelectQ(OdbcConnString, "select name from stock order by id").Rows(0)(0))
-        Assert.Equal(1, Db.SelectQ(Host, User, Password, Database, "select name from stock where qty < 5").Rows.Count)
+        Dim Elsewhere As New UDBF.ODBC(OdbcConnString.Replace("Database=" & Database, "Database=information_schema")) With {.LogMode = False}
+        Assert.Equal(1, Elsewhere.SelectQ(Host, User, Password, Database, "select name from stock where qty < 5").Rows.Count)
         Dim Grid As New DataGridView
         Db.loadGrid("select name, qty from stock", Grid)
         Assert.Equal(2, DirectCast(Grid.DataSource, DataTable).Rows.Count)
-        Dim Table As DataTable = Db.loadGrid(Host, User, Password, Database, "select name from stock where qty < 5", Grid)
+        Dim Table As DataTable = Elsewhere.loadGrid(Host, User, Password, Database, "select name from stock where qty < 5", Grid)
         Assert.Same(Table, Grid.DataSource)
         Assert.Equal("Ink", Table.Rows(0)(0))
     End Sub
