@@ -184,6 +184,10 @@ Public Class MySQL
         MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Connection Timeout=" + mTimeOut + ";Port=" & mPort & ";default command timeout=" + mCommandTimeOut + ";Protocol=" + mProtocol + ";CharSet=" + mCharSet + ";"
         Return MySQLServerDetails
     End Function
+
+    Private Function getConnString(ByVal Host As String, ByVal User As String, ByVal Password As String, ByVal Database As String) As String
+        Return "host=" + Host + ";user id=" + User + ";password=" + Password + ";database=" + Database + ";"
+    End Function
     Public Function convertDate(ByVal rawDate As String) As String
         Dim dtOut As String
 
@@ -309,7 +313,7 @@ Public Class MySQL
         Dim strSql As String
         Dim i As Integer
 
-        MySQLConnection.ConnectionString = "host=" + Host + ";user id=" + User + ";password=" + Password + ";database=" + Database + ";"
+        MySQLConnection.ConnectionString = getConnString(Host, User, Password, Database)
         strSql = "insert into " + Table + "("
         For i = 0 To (Count - 2)
             strSql = strSql + Fields(i) + ","
@@ -437,7 +441,7 @@ Public Class MySQL
         Dim MySQLCommand As New MySqlClient.MySqlCommand
 
         Try
-            MySQLConnection.ConnectionString = "host=" + Host + ";user id=" + User + ";password=" + Password + ";database=" + Database + ";"
+            MySQLConnection.ConnectionString = getConnString(Host, User, Password, Database)
             MySQLCommand.CommandText = Query
             SqlDataAdapter.SelectCommand = MySQLCommand
             SqlDataAdapter.SelectCommand.Connection = MySQLConnection
@@ -727,7 +731,7 @@ Public Class MySQL
 
     Public Function loadGrid(ByVal Host As String, ByVal User As String, ByVal Password As String, ByVal Database As String, ByVal Query As String, ByVal Grid As DataGridView) As DataTable
         Dim dtTable As New DataTable
-        Dim MySQLConnection As New MySqlConnection("host=" + Host + ";user id=" + User + ";password=" + Password + ";database=" + Database + ";")
+        Dim MySQLConnection As New MySqlConnection(getConnString(Host, User, Password, Database))
         Dim SqlDataAdapter As New MySqlClient.MySqlDataAdapter
         Dim MySQLCommand As New MySqlClient.MySqlCommand
 
