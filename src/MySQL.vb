@@ -173,11 +173,7 @@ Public Class MySQL
     End Sub
 
     Public Function getConnString() As String
-        Dim MySQLServerDetails, host As String
-        host = mHost
-        Dim DB As String = mDB
-        Dim PW As String = mPassword
-        Dim UsrN As String = mUser
+        Dim MySQLServerDetails As String
 
         MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Connection Timeout=" + mTimeOut + ";Port=" + mPort + ";Encryption=" + mEncryption + ";default command timeout=" + mCommandTimeOut + ";Connection Timeout=" + mTimeOut + ";Protocol=" + mProtocol + ";CharSet=" + mCharSet + ";Ignore Prepare=" + mIgnorePrepare + ";"
         MySQLServerDetails = "host=" + mHost + ";database=" & mDB & ";User Id=" & mUser & ";password=" & mPassword & ";Connection Timeout=" + mTimeOut + ";Port=" + mPort + ";Protocol=" + mProtocol + ";Ignore Prepare=" + mIgnorePrepare + ";"
@@ -203,10 +199,7 @@ Public Class MySQL
 
     Public Function RunCommand(ByVal Query As String) As Integer
 
-        Dim dtTable As New DataTable
-
         Dim MySQLConnection As New MySqlClient.MySqlConnection
-        Dim SqlDataAdapter As New MySqlClient.MySqlDataAdapter
         Dim MySQLCommand As New MySqlClient.MySqlCommand
 
         Try
@@ -268,13 +261,11 @@ Public Class MySQL
 
     Public Function ResetCounter(ByVal Table As String) As Integer
 
-        Dim dtTable As New DataTable
         Dim Query As String
 
         Query = "ALTER TABLE " & Table & " AUTO_INCREMENT = 1;"
 
         Dim MySQLConnection As New MySqlClient.MySqlConnection
-        Dim SqlDataAdapter As New MySqlClient.MySqlDataAdapter
         Dim MySQLCommand As New MySqlClient.MySqlCommand
 
         Try
@@ -467,15 +458,12 @@ Public Class MySQL
 
     Public Function SelectString(ByVal Query As String) As String
 
-        Dim dtTable As New DataTable
-
         Dim MySQLConnection As New MySqlClient.MySqlConnection
 
         Dim MySQLCommand As New MySqlClient.MySqlCommand
 
 
         Dim reader As MySqlDataReader
-        Dim str As String
 
         Try
             MySQLConnection.ConnectionString = getConnString()
@@ -560,8 +548,6 @@ Public Class MySQL
     End Function
     Public Function SelectLong(ByVal Query As String) As Long
 
-        Dim dtTable As New DataTable
-
         Dim MySQLConnection As New MySqlClient.MySqlConnection
 
         Dim MySQLCommand As New MySqlClient.MySqlCommand
@@ -603,7 +589,6 @@ Public Class MySQL
 
     End Function
     Public Function SelectInt(ByVal Query As String) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -643,7 +628,6 @@ Public Class MySQL
     End Function
 
     Public Function SelectSingle(ByVal Query As String) As Single
-        Dim dtTable As New DataTable
 
         Dim MySQLConnection As New MySqlClient.MySqlConnection
 
@@ -685,8 +669,6 @@ Public Class MySQL
     End Function
 
     Public Function SelectDouble(ByVal Query As String) As Double
-
-        Dim dtTable As New DataTable
 
         Dim MySQLConnection As New MySqlClient.MySqlConnection
 
@@ -802,7 +784,6 @@ Public Class MySQL
 
     Public Function Update(ByVal ConnString As String, ByVal Query As String) As Integer
         Dim conn As New MySqlConnection
-        Dim adp As New MySqlClient.MySqlDataAdapter
 
         Dim cmd As New MySqlCommand
         conn.ConnectionString = ConnString
@@ -831,7 +812,6 @@ Public Class MySQL
 
     Public Function Update(ByVal Query As String) As Integer
         Dim conn As New MySqlConnection
-        Dim adp As New MySqlClient.MySqlDataAdapter
 
         Dim cmd As New MySqlCommand
         conn.ConnectionString = getConnString()
@@ -856,7 +836,6 @@ Public Class MySQL
         End Try
     End Function
     Public Function loadCBO(ByVal Table As String, ByVal Field As String, ByVal Combo As ComboBox, ByVal Where As String) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -889,7 +868,6 @@ Public Class MySQL
         Return 0
     End Function
     Public Function loadCBO(ByVal Table As String, ByVal Field As String, ByVal Combo As ComboBox) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -926,7 +904,6 @@ Public Class MySQL
 
 
     Public Function loadCBO(ByVal Table As String, ByVal strField As String, ByVal intField As String, ByVal Combo As ComboBox, ByVal Where As String) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -959,7 +936,6 @@ Public Class MySQL
         Return 0
     End Function
     Public Function loadCBO(ByVal Table As String, ByVal strField As String, ByVal intField As String, ByVal Combo As ComboBox) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -992,7 +968,6 @@ Public Class MySQL
         Return 0
     End Function
     Public Function loadCBO(ByVal Table As String, ByVal Field As String, ByVal Condition As String, ByVal Combo As ComboBox, ByVal cCode As Integer) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -1025,7 +1000,6 @@ Public Class MySQL
     End Function
 
     Public Function loadCBO(ByVal Table As String, ByVal strField As String, ByVal intField As String, ByVal Combo As ListBox, ByVal Where As String) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -1058,7 +1032,6 @@ Public Class MySQL
         Return 0
     End Function
     Public Function loadListbox(ByVal Table As String, ByVal strField As String, ByVal intField As String, ByVal Combo As ListBox, ByVal Condition As String) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -1092,7 +1065,6 @@ Public Class MySQL
     End Function
 
     Public Function loadListbox(ByVal Table As String, ByVal strField As String, ByVal intField As String, ByVal Combo As ListBox) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -1126,7 +1098,6 @@ Public Class MySQL
     End Function
 
     Public Function loadListbox(ByVal Table As String, ByVal Field As String, ByVal List As ListBox, ByVal Condition As Integer) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -1161,7 +1132,6 @@ Public Class MySQL
 
 
     Public Function loadListbox(ByVal Table As String, ByVal Field As String, ByVal List As ListBox) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -1195,7 +1165,6 @@ Public Class MySQL
     End Function
 
     Public Function loadListbox(ByVal Table As String, ByVal Field As String, ByVal Condition As String, ByVal List As ListBox, ByVal cCode As Integer) As Integer
-        Dim dtTable As New DataTable
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         Dim reader As MySqlDataReader
@@ -1230,7 +1199,6 @@ Public Class MySQL
 
     Public Function UpdateS(ByVal Query As String) As Integer
         Dim conn As New MySqlConnection
-        Dim adp As New MySqlClient.MySqlDataAdapter
 
         Dim cmd As New MySqlCommand
         conn.ConnectionString = getConnString()
@@ -1278,7 +1246,6 @@ Public Class MySQL
         Dim strsql As String
         Dim i As Integer
         Dim conn As New MySqlConnection
-        Dim adp As New MySqlClient.MySqlDataAdapter
 
 
         Dim cmd As New MySqlCommand
@@ -1316,7 +1283,6 @@ Public Class MySQL
         Dim strsql As String
         Dim i As Integer
         Dim conn As New MySqlConnection
-        Dim adp As New MySqlClient.MySqlDataAdapter
 
 
         Dim cmd As New MySqlCommand
@@ -1352,7 +1318,6 @@ Public Class MySQL
     End Sub
     Public Function Delete(ByVal ConnString As String, ByVal Query As String) As Integer
         Dim conn As New MySqlConnection
-        Dim adp As New MySqlClient.MySqlDataAdapter
         Dim cmd As New MySqlCommand
         conn.ConnectionString = ConnString
         Try
@@ -1378,7 +1343,6 @@ Public Class MySQL
     End Function
     Public Function Delete(ByVal Query As String) As Integer
         Dim conn As New MySqlConnection
-        Dim adp As New MySqlClient.MySqlDataAdapter
         Dim cmd As New MySqlCommand
         conn.ConnectionString = getConnString()
         Try
@@ -1402,7 +1366,6 @@ Public Class MySQL
     End Function
     Public Function DeleteS(ByVal ConnString As String, ByVal Query As String) As Integer
         Dim conn As New MySqlConnection
-        Dim adp As New MySqlClient.MySqlDataAdapter
         Dim cmd As New MySqlCommand
         conn.ConnectionString = ConnString
         Try
@@ -1426,7 +1389,6 @@ Public Class MySQL
     End Function
     Public Function DeleteS(ByVal Query As String) As Integer
         Dim conn As New MySqlConnection
-        Dim adp As New MySqlClient.MySqlDataAdapter
         Dim cmd As New MySqlCommand
         conn.ConnectionString = getConnString()
         Try
@@ -1511,7 +1473,6 @@ Public Class MySQL
     Public Function Trim(ByVal Exp As String) As String
         Dim i As Integer = 0
         Dim stLen As Integer
-        Dim strtemp As String
         stLen = Len(Exp)
         For i = stLen - 1 To 0 Step -1
             If Mid(Exp, i + 1, 1) = " " Then
@@ -1545,10 +1506,9 @@ Public Class MySQL
 
     Public Function RupeesToWord(ByVal MyNumber)
         Dim Temp
-        Dim Rupees As String
         Dim Paisa
         Dim DecimalPlace, iCount
-        Dim Hundreds, Words As [String]
+        Dim Hundreds As [String]
         Dim place(9) As [String]
         place(0) = " Thousand "
         place(2) = " Lakh "
