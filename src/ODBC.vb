@@ -275,7 +275,6 @@ Public Class ODBC
     End Function
 
     Public Function SelectString(ByVal Query As String) As String
-        Dim dt As New DataTable
         Dim con As New OdbcConnection
         Dim cmd As New OdbcCommand
         Dim dr As OdbcDataReader
@@ -362,7 +361,6 @@ Public Class ODBC
     End Function
 
     Public Function SelectLong(ByVal Query As String) As Long
-        Dim dt As New DataTable
         Dim con As New OdbcConnection
         Dim cmd As New OdbcCommand
         Dim dr As OdbcDataReader
@@ -397,7 +395,6 @@ Public Class ODBC
     End Function
 
     Public Function SelectInt(ByVal Query As String) As Integer
-        Dim dt As New DataTable
         Dim con As New OdbcConnection
         Dim cmd As New OdbcCommand
         Dim dr As OdbcDataReader
@@ -434,7 +431,6 @@ Public Class ODBC
     End Function
 
     Public Function SelectSingle(ByVal Query As String) As Single
-        Dim dt As New DataTable
         Dim con As New OdbcConnection
         Dim cmd As New OdbcCommand
         Dim dr As OdbcDataReader
@@ -467,7 +463,6 @@ Public Class ODBC
     End Function
 
     Public Function SelectDouble(ByVal Query As String) As Double
-        Dim dt As New DataTable
         Dim con As New OdbcConnection
         Dim cmd As New OdbcCommand
         Dim dr As OdbcDataReader
@@ -559,7 +554,6 @@ Public Class ODBC
 
     Public Function Update(ByVal ConnString As String, ByVal Query As String) As Integer
         Dim con As New OdbcConnection
-        Dim da As New OdbcDataAdapter
         Dim cmd As New OdbcCommand
         con.ConnectionString = ConnString
         Try
@@ -586,7 +580,6 @@ Public Class ODBC
 
     Public Function Update(ByVal Query As String) As Integer
         Dim con As New OdbcConnection
-        Dim da As New OdbcDataAdapter
         Dim cmd As New OdbcCommand
 
         con.ConnectionString = mConnString
@@ -898,7 +891,6 @@ Public Class ODBC
 
     Public Function UpdateS(ByVal Query As String) As Integer
         Dim con As New OdbcConnection
-        Dim da As New OdbcDataAdapter
         Dim cmd As New OdbcCommand
 
         con.ConnectionString = mConnString
@@ -954,7 +946,6 @@ Public Class ODBC
         End While
         upd = upd & Fields(i) & "=? where " & Where
         Dim con As New OdbcConnection
-        Dim da As New OdbcDataAdapter
         Dim cmd As New OdbcCommand
         For j As Integer = 0 To i
             cmd.Parameters.AddWithValue("@p" & j, If(Values(j), ""))
@@ -991,7 +982,6 @@ Public Class ODBC
         upd = upd & Fields(i) & "=? "
 
         Dim con As New OdbcConnection
-        Dim da As New OdbcDataAdapter
         Dim cmd As New OdbcCommand
         For j As Integer = 0 To i
             cmd.Parameters.AddWithValue("@p" & j, If(Values(j), ""))
@@ -1020,7 +1010,6 @@ Public Class ODBC
 
     Public Function Delete(ByVal ConnString As String, ByVal Query As String) As Integer
         Dim con As New OdbcConnection
-        Dim da As New OdbcDataAdapter
         Dim cmd As New OdbcCommand
         con.ConnectionString = ConnString
         Try
@@ -1045,7 +1034,6 @@ Public Class ODBC
 
     Public Function Delete(ByVal Query As String) As Integer
         Dim con As New OdbcConnection
-        Dim da As New OdbcDataAdapter
         Dim cmd As New OdbcCommand
 
         con.ConnectionString = mConnString
@@ -1071,7 +1059,6 @@ Public Class ODBC
 
     Public Function DeleteS(ByVal ConnString As String, ByVal Query As String) As Integer
         Dim con As New OdbcConnection
-        Dim da As New OdbcDataAdapter
         Dim cmd As New OdbcCommand
         con.ConnectionString = ConnString
         Try
@@ -1095,7 +1082,6 @@ Public Class ODBC
 
     Public Function DeleteS(ByVal Query As String) As Integer
         Dim con As New OdbcConnection
-        Dim da As New OdbcDataAdapter
         Dim cmd As New OdbcCommand
 
         con.ConnectionString = mConnString
