@@ -65,7 +65,7 @@ Public Class Access
     Public Function getACBalance(ByVal aCode As Integer, ByVal cCode As Integer) As Double
         Dim bal As Double
         Dim isCredit As String
-        Dim opbal, dr, cr As Double
+        Dim opbal, dr As Double
         Dim years As String = Me.loadSession
         opbal = ToDouble(Me.SelectValue("select opbal from acheadbal where sessions=? and ccode=? and acode=?", years, cCode, aCode))
         isCredit = Convert.ToString(Me.SelectValue("select dc from acheadbal where sessions=? and ccode=? and acode=?", years, cCode, aCode))
@@ -125,7 +125,6 @@ Public Class Access
         Query = Query & Fields(i) & "=? where " & Where
 
         Dim conn As New OleDbConnection()
-        Dim adapt As New OleDbDataAdapter()
         Dim cmd As New OleDbCommand
         conn.ConnectionString = Me.getConnstring
         Try
@@ -158,7 +157,6 @@ Public Class Access
         Query = Query & Fields(i) & "=? "
 
         Dim conn As New OleDbConnection()
-        Dim adapt As New OleDbDataAdapter()
         Dim cmd As New OleDbCommand
         conn.ConnectionString = Me.getConnstring
         Try
@@ -547,7 +545,6 @@ Public Class Access
 
     Public Function SelectString(ByVal Query As String) As String
         Dim Result As New DataTable
-        Dim con As String = Me.getConnstring
         Dim conn As OleDbConnection
         Dim da As OleDbDataAdapter
         conn = New OleDbConnection(getConnstring)
@@ -723,7 +720,6 @@ Public Class Access
         Dim cmd As New OleDbCommand
         Dim da As OleDbDataAdapter
         conn = New OleDbConnection(getConnstring)
-        Dim Query As String = cmd.CommandText
         Try
             conn.Open()
             cmd.Connection = conn
