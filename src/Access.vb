@@ -51,8 +51,8 @@ Public Class Access
     End Sub
 
     Private Sub Enter_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
-        If e.KeyCode = 13 Then
-            If e.KeyCode = 13 Then
+        If e.KeyCode = Keys.Enter Then
+            If e.KeyCode = Keys.Enter Then
                 SendKeys.Send("{TAB}")
             End If
         End If
