@@ -692,7 +692,6 @@ Public Class Access
         Dim da As OleDbDataAdapter
         conn = New OleDbConnection(getConnstring)
         cmd.CommandText = Query
-        Query = cmd.CommandText
         Try
             conn.Open()
 

@@ -1445,7 +1445,6 @@ Public Class MySQL
         Dim SqlDataAdapter As New MySqlClient.MySqlDataAdapter
         Dim MySQLCommand As New MySqlClient.MySqlCommand
         MySQLCommand.CommandTimeout = 10000
-        SqlDataAdapter = New MySqlClient.MySqlDataAdapter
 
         Try
             MySQLConnection.ConnectionString = getConnString()
@@ -1456,8 +1455,7 @@ Public Class MySQL
             SqlDataAdapter.Fill(dtTable)
 
 
-            Dim myPath As String = Path
-            dtTable.WriteXml(myPath, XmlWriteMode.WriteSchema)
+            dtTable.WriteXml(Path, XmlWriteMode.WriteSchema)
         Catch ex As Exception
             If mNotify Then
                 MsgBox(ex.Message)
@@ -1508,8 +1506,8 @@ Public Class MySQL
         Dim Temp
         Dim Paisa
         Dim DecimalPlace, iCount
-        Dim Hundreds As [String]
-        Dim place(9) As [String]
+        Dim Hundreds As String
+        Dim place(9) As String
         place(0) = " Thousand "
         place(2) = " Lakh "
         place(4) = " Crore "
@@ -1566,7 +1564,6 @@ Public Class MySQL
                     MyNumber = Left(MyNumber, Len(MyNumber) - 2)
                 Else
                     If Trim(ConvertTens(Temp) & place(iCount)) = "Lakh" Or Trim(ConvertTens(Temp) & place(iCount)) = "Crore" Or Trim(ConvertTens(Temp) & place(iCount)) = "Arab" Then
-                        t = t
                         MyNumber = Left(MyNumber, Len(MyNumber) - 2)
                     Else
                         t = ConvertTens(Temp) & place(iCount) & t
@@ -1583,7 +1580,7 @@ Public Class MySQL
     End Function
 
     Private Function ConvertHundreds(ByVal MyNumber)
-        Dim Result As [String]
+        Dim Result As String
         Dim Temp As String
         ' Exit if there is nothing to convert.
         If Val(MyNumber) = 0 Then

@@ -675,8 +675,7 @@ Public Class ODBC
             cmd.Connection = con
             dr = cmd.ExecuteReader()
             While dr.Read
-                Dim myIt As New MyList(CStr(dr.GetValue(0)), CInt(dr.GetValue(1)))
-                Combo.Items.Add(myIt)
+                Combo.Items.Add(New MyList(CStr(dr.GetValue(0)), CInt(dr.GetValue(1))))
             End While
         Catch ex As Exception
             If mNotify Then
@@ -1145,7 +1144,7 @@ Public Class ODBC
         Dim val As String = ""
         Dim sql As String
         sql = "select max(" & Field & ") from " & Table
-        val = Me.SelectInt(sql) + 0
+        val = Me.SelectInt(sql)
         Return (val)
     End Function
 
@@ -1153,7 +1152,7 @@ Public Class ODBC
         Dim val As String = ""
         Dim sql As String
         sql = "select max(" & Field & ") from " & Table & " where " & Where
-        val = Me.SelectInt(sql) + 0
+        val = Me.SelectInt(sql)
         Return (val)
     End Function
 End Class
