@@ -374,10 +374,10 @@ Public Class ODBC
                 If IsDBNull(dr.GetValue(0)) Then
                     Return 0
                 End If
-                Dim a As Long = dr.GetValue(0)
+                Dim value As Long = dr.GetValue(0)
                 con.Close()
                 con.Dispose()
-                Return a
+                Return value
             End If
 
         Catch ex As Exception
@@ -408,11 +408,11 @@ Public Class ODBC
                 If IsDBNull(dr.GetValue(0)) Then
                     Return 0
                 End If
-                Dim a As Integer
-                a = dr.GetValue(0)
+                Dim value As Integer
+                value = dr.GetValue(0)
                 con.Close()
                 con.Dispose()
-                Return a
+                Return value
             End If
 
 
@@ -444,9 +444,9 @@ Public Class ODBC
                 If IsDBNull(dr.GetValue(0)) Then
                     Return 0.0
                 End If
-                Dim a As Single
-                a = dr.GetValue(0)
-                Return a
+                Dim value As Single
+                value = dr.GetValue(0)
+                Return value
             End If
         Catch ex As Exception
             If mNotify Then
@@ -476,11 +476,11 @@ Public Class ODBC
                 If IsDBNull(dr.GetValue(0)) Then
                     Return 0.0
                 End If
-                Dim a As Double
-                a = dr.GetValue(0)
+                Dim value As Double
+                value = dr.GetValue(0)
                 con.Close()
                 con.Dispose()
-                Return a
+                Return value
             End If
             con.Close()
             con.Dispose()
@@ -536,15 +536,15 @@ Public Class ODBC
         xmlw.WriteStartElement("members")
         xmlw.WriteStartElement("member")
         xmlw.WriteAttributeString("position", "regular")
-        Dim IntVar As Integer = 4
-        xmlw.WriteAttributeString("years", IntVar.ToString("G"))
+        Dim years As Integer = 4
+        xmlw.WriteAttributeString("years", years.ToString("G"))
         xmlw.WriteElementString("Address", "2374 Ash St.")
-        Dim dt As Date = #12/12/1999#
-        xmlw.WriteElementString("birthday", dt.ToString("yyyy-MM-dd"))
-        Dim cont As Integer = 23443
-        xmlw.WriteElementString("contributions", cont.ToString("G"))
-        Dim bln As Boolean = True
-        xmlw.WriteElementString("local", bln.ToString)
+        Dim birthday As Date = #12/12/1999#
+        xmlw.WriteElementString("birthday", birthday.ToString("yyyy-MM-dd"))
+        Dim contribute As Integer = 23443
+        xmlw.WriteElementString("contributions", contribute.ToString("G"))
+        Dim isLocal As Boolean = True
+        xmlw.WriteElementString("local", isLocal.ToString)
         xmlw.WriteEndElement()
         xmlw.WriteEndElement()
         xmlw.Flush()
