@@ -1230,8 +1230,8 @@ Public Class MySQL
     Private Sub EnterkeyHandler()
         For Each control As Control In mForm.Controls
             AddHandler control.KeyDown, AddressOf Enter_KeyDown
-            For Each control1 As Control In control.Controls
-                AddHandler control1.KeyDown, AddressOf Enter_KeyDown
+            For Each innerControl As Control In control.Controls
+                AddHandler innerControl.KeyDown, AddressOf Enter_KeyDown
             Next
         Next
     End Sub
@@ -1439,7 +1439,7 @@ Public Class MySQL
 
     End Function
     Public Sub writeXML(ByVal Path As String, ByVal Query As String)
-        Dim dtTable As New DataSet
+        Dim ds As New DataSet
 
         Dim MySQLConnection As New MySqlClient.MySqlConnection
         Dim SqlDataAdapter As New MySqlClient.MySqlDataAdapter
@@ -1452,10 +1452,10 @@ Public Class MySQL
             MySQLCommand.Connection = MySQLConnection
             MySQLCommand.CommandText = Query
             SqlDataAdapter.SelectCommand = MySQLCommand
-            SqlDataAdapter.Fill(dtTable)
+            SqlDataAdapter.Fill(ds)
 
 
-            dtTable.WriteXml(Path, XmlWriteMode.WriteSchema)
+            ds.WriteXml(Path, XmlWriteMode.WriteSchema)
         Catch ex As Exception
             If mNotify Then
                 MsgBox(ex.Message)
