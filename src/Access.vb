@@ -44,8 +44,8 @@ Public Class Access
     Private Sub EnterkeyHandler()
         For Each c As Control In mForm.Controls
             AddHandler c.KeyDown, AddressOf Me.Enter_KeyDown
-            For Each xy As Control In c.Controls
-                AddHandler xy.KeyDown, AddressOf Me.Enter_KeyDown
+            For Each inner As Control In c.Controls
+                AddHandler inner.KeyDown, AddressOf Me.Enter_KeyDown
             Next
         Next
     End Sub
@@ -849,9 +849,9 @@ Public Class Access
     Public Sub Log(ByVal Message As String)
         Try
             Dim fl As String = "log" & Date.Now.Date.ToString("ddMMyyyy") & ".txt"
-            Dim str As New System.IO.StreamWriter(fl, True)
-            str.WriteLine(Message)
-            str.Close()
+            Dim writer As New System.IO.StreamWriter(fl, True)
+            writer.WriteLine(Message)
+            writer.Close()
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
